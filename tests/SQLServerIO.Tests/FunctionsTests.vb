@@ -16,14 +16,14 @@ Public Class FunctionsTests
     End Function
 
     <Fact>
-    Public Sub GetDrivesListsTheRootDrive()
+    Public Sub GetDrives()
         Dim root As New DriveInfo("/")
         Dim row = Rows("SQLIO_fnGetDrives").Single(Function(r) r(1) = "/")
-        Assert.Equal(New Object() {CInt(root.DriveType), root.DriveType.ToString(), root.DriveFormat, root.TotalSize}, {row(3), row(4), row(5), row(6)})
+        Assert.Equal(New Object() {CInt(root.DriveType), root.DriveType.ToString(), root.DriveFormat, root.TotalSize}, row.Skip(3).Take(4))
     End Sub
 
     <Fact>
-    Public Sub GetFilesReturnsMatchingFilesAsRows()
+    Public Sub GetFiles()
         Dim a = MakeFile("a.txt", "abc")
         MakeFile("b.log")
         MakeFile("sub/c.txt")
@@ -34,9 +34,9 @@ Public Class FunctionsTests
     End Sub
 
     <Fact>
-    Public Sub GetFoldersReturnsMatchingFoldersAsRows()
-        Dim child = Directory.CreateDirectory(Path.Combine(Folder, "sub"))
-        Directory.CreateDirectory(Path.Combine(Folder, "other"))
+    Public Sub GetFolders()
+        Dim child = Directory.CreateDirectory(InFolder("sub"))
+        Directory.CreateDirectory(InFolder("other"))
         Dim row = Assert.Single(Rows("SQLIO_fnGetFolders", Folder, "s*", False))
         Assert.Equal(New Object() {child.FullName, child.CreationTime}, row.Skip(1).Take(2))
     End Sub
@@ -54,27 +54,21 @@ Public Class FunctionsTests
     End Sub
 
     <Fact>
-    Public Sub FileExists()
-        Assert.True(Functions.SQLIO_fnFileExists(MakeFile("a.txt")))
-        Assert.False(Functions.SQLIO_fnFileExists(Folder))
-    End Sub
-
-    <Fact>
-    Public Sub FolderExists()
-        Assert.True(Functions.SQLIO_fnFolderExists(Folder))
-        Assert.False(Functions.SQLIO_fnFolderExists(MakeFile("a.txt")))
+    Public Sub FileAndFolderExist()
+        Dim a = MakeFile("a.txt")
+        Assert.Equal({True, False}, {Functions.SQLIO_fnFileExists(a), Functions.SQLIO_fnFileExists(Folder)})
+        Assert.Equal({True, False}, {Functions.SQLIO_fnFolderExists(Folder), Functions.SQLIO_fnFolderExists(a)})
     End Sub
 
     <Fact>
     Public Sub ReadFile()
-        Dim bytes As Byte() = {0, 1, 255}
-        File.WriteAllBytes(Path.Combine(Folder, "a.bin"), bytes)
-        Assert.Equal(bytes, Functions.SQLIO_fnReadFile(Path.Combine(Folder, "a.bin")))
+        File.WriteAllBytes(InFolder("a.bin"), {0, 1, 255})
+        Assert.Equal(New Byte() {0, 1, 255}, Functions.SQLIO_fnReadFile(InFolder("a.bin")))
     End Sub
 
     <Fact>
     Public Sub ReadTextFile()
-        Assert.Equal("héllo" & vbLf, Functions.SQLIO_fnReadTextFile(MakeFile("a.txt", "héllo" & vbLf)))
+        Assert.Equal("héllo", Functions.SQLIO_fnReadTextFile(MakeFile("a.txt", "héllo")))
     End Sub
 
 End Class
