@@ -59,11 +59,8 @@ Public Class StoredProcedures
             searchPattern = "*.*"
         End If
 
-        Dim fInfo As FileInfo
-
         For Each f As String In Directory.GetFiles(path, searchPattern, mySearchOption)
-            fInfo = New FileInfo(f)
-            If fInfo.LastWriteTime < maxAge Then
+            If New FileInfo(f).LastWriteTime < maxAge Then
                 File.Delete(f)
                 SqlContext.Pipe.Send("Deleted: " & f)
             End If
