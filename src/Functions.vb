@@ -51,7 +51,7 @@ Public Shared Function SQLIO_fnGetDrives() As IEnumerable
 
     Public Shared Sub GetFilesFillRow(ByVal path As Object, <Out()> ByRef filePath As String, _
              <Out()> ByRef fileName As String, _
-             <Out()> ByRef [extension] As String, _
+             <Out()> ByRef extension As String, _
              <Out()> ByRef directoryName As String, _
              <Out()> ByRef CreatedTime As Date, _
              <Out()> ByRef CreatedTimeUTC As Date, _
@@ -75,7 +75,7 @@ Public Shared Function SQLIO_fnGetDrives() As IEnumerable
         fileName = myFile.Name
         fileLength = myFile.Length
         isReadOnly = myFile.IsReadOnly
-        [extension] = myFile.Extension
+        extension = myFile.Extension
 
     End Sub
 
